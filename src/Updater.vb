@@ -1,0 +1,132 @@
+Imports System.IO.Compression
+Imports System.ComponentModel
+Imports System.Net
+Public Class Updater
+
+    Private ReadToClose As Boolean = False
+    Private link As String = "https://updates.example/Global-Access/LastedVersionFiles.zip"
+    Private speedtimer As New Stopwatch
+    Private InstallPath As String
+
+    Private Sub Updater_Load(sender As Object, e As EventArgs) Handles Me.Load
+        CheckForIllegalCrossThreadCalls = False
+        Dim arg As String = Command()
+
+        If Not arg = "" Then
+            InstallPath = Replace(arg, """", "")
+        Else
+            MsgBox("Please insert a valid argument!", MsgBoxStyle.Critical)
+            ReadToClose = True
+            End
+        End If
+
+        Downloader.RunWorkerAsync()
+
+    End Sub
+
+    Private Sub Updater_Closing(sender As Object, e As FormClosingEventArgs) Handles Me.Closing
+        If Not ReadToClose Then
+            If MsgBox("Do you want to cancel the update(s)?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Global Access") = MsgBoxResult.Yes Then
+                Try
+                    My.Computer.FileSystem.DeleteDirectory("C:\GA_temp", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                Catch ex As Exception
+
+                End Try
+                End
+            Else
+                e.Cancel = True
+            End If
+        Else
+            End
+        End If
+    End Sub
+
+    Private Sub Downloader_DoWork(sender As Object, e As DoWorkEventArgs) Handles Downloader.DoWork
+        Try
+            Dim client As New WebClient
+            AddHandler client.DownloadProgressChanged, AddressOf client_ProgressChanged
+            AddHandler client.DownloadFileCompleted, AddressOf client_DownloadCompleted
+
+            My.Computer.FileSystem.CreateDirectory("C:\GA_temp")
+            Try
+                My.Computer.FileSystem.DeleteFile("C:\GA_temp\files.tmp")
+            Catch ex As Exception
+
+            End Try
+
+            speedtimer.Start()
+            client.DownloadFileAsync(New Uri(link), "C:\GA_temp\files.tmp")
+        Catch ex As Exception
+            MsgBox("Could not download the update(s)!", MsgBoxStyle.Critical, "Global Access")
+            ReadToClose = True
+            End
+        End Try
+
+    End Sub
+
+    Private Sub client_ProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
+        Dim received As Double = Double.Parse(e.BytesReceived.ToString())
+        Dim total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim percentage As Double = (received / total) * 100
+
+        LabelSize.Text = "Downloaded: " & Math.Round(received / 1024 / 1000, 2).ToString & " MB out of " & Math.Round(total / 1024 / 1000, 2).ToString & " MB"
+        ProgressBarSystem.Value = Integer.Parse(Math.Truncate(percentage).ToString())
+        LabelPourcentage.Text = Integer.Parse(Math.Truncate(percentage).ToString()) & "%"
+        LabelSpeed.Text = "Speed: " & Math.Round(received / 1024 / 1000 / speedtimer.Elapsed.TotalSeconds, 2).ToString & " MB/s"
+    End Sub
+
+    Private Sub client_DownloadCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
+        speedtimer.Stop()
+
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
+            Try
+                My.Computer.FileSystem.DeleteFile("C:\GA_temp\files.tmp")
+            Catch ex As Exception
+
+            End Try
+            MsgBox("Could not download the update(s)!", MsgBoxStyle.Critical, "Global Access")
+            ReadToClose = True
+            End
+        End If
+
+        LabelSize.Text = "Installing..."
+        Extractor.RunWorkerAsync()
+
+    End Sub
+
+    Private Sub Extractor_DoWork(sender As Object, e As DoWorkEventArgs) Handles Extractor.DoWork
+        Try
+            My.Computer.FileSystem.DeleteDirectory(InstallPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
+        Catch ex As Exception
+
+        End Try
+
+        Try
+            My.Computer.FileSystem.CreateDirectory(InstallPath)
+            ZipFile.ExtractToDirectory("C:\GA_temp\files.tmp", InstallPath)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            ReadToClose = True
+            End
+        End Try
+    End Sub
+
+    Private Sub Extractor_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles Extractor.RunWorkerCompleted
+        LabelSize.Text = "Starting..."
+
+        Try
+            Process.Start(InstallPath & "\Global Access.exe")
+            ReadToClose = True
+            End
+        Catch ex As Exception
+            MsgBox("Could not start Global Access!", MsgBoxStyle.Critical, "Global Access")
+            ReadToClose = True
+            End
+        End Try
+
+    End Sub
+
+    Private Sub ButtonCancel_Click(sender As Object, e As EventArgs) Handles ButtonCancel.Click
+        Me.Close()
+    End Sub
+End Class
