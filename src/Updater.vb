@@ -24,7 +24,7 @@ Public Class Updater
 
     End Sub
 
-    Private Sub Updater_Closing(sender As Object, e As FormClosingEventArgs) Handles Me.Closing
+    Private Sub Updater_Closing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If Not ReadToClose Then
             If MsgBox("Do you want to cancel the update(s)?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Global Access") = MsgBoxResult.Yes Then
                 Try
