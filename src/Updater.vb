@@ -4,7 +4,7 @@ Imports System.Net
 Public Class Updater
 
     Private ReadToClose As Boolean = False
-    Private link As String = "https://updates.example/Global-Access/LastedVersionFiles.zip"
+    Private link As String = If(Environment.GetEnvironmentVariable("UPDATE_LINK"), "https://updates.example/Global-Access/LastedVersionFiles.zip")
     Private speedtimer As New Stopwatch
     Private InstallPath As String
 
@@ -65,6 +65,7 @@ Public Class Updater
     End Sub
 
     Private Sub client_ProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
+        If InvokeRequired Then Invoke(New DownloadProgressChangedEventHandler(AddressOf client_ProgressChanged), sender, e) : Exit Sub
         Dim received As Double = Double.Parse(e.BytesReceived.ToString())
         Dim total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
         Dim percentage As Double = (received / total) * 100
@@ -76,6 +77,7 @@ Public Class Updater
     End Sub
 
     Private Sub client_DownloadCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
+        If InvokeRequired Then Invoke(New AsyncCompletedEventHandler(AddressOf client_DownloadCompleted), sender, e) : Exit Sub
         speedtimer.Stop()
 
         If e.Cancelled OrElse e.Error IsNot Nothing Then
