@@ -90,8 +90,8 @@ Public Class UpdaterTests
         Return IO.File.ReadAllBytes(archive)
     End Function
 
-    ' Answers one request on 127.0.0.1 with body (404 when it is Nothing) under the given Content-Length,
-    ' and holds the connection open until the test ends.
+    ' Answers one request on 127.0.0.1 with body (404 when it is Nothing); given a Content-Length,
+    ' it sends that instead of the body's and holds the connection open until the test ends.
     Private Function Serve(body As Byte(), Optional length As Integer = -1) As String
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
