@@ -68,7 +68,7 @@ Public Class Updater
         If InvokeRequired Then Invoke(New DownloadProgressChangedEventHandler(AddressOf client_ProgressChanged), sender, e) : Exit Sub
         Dim received As Double = Double.Parse(e.BytesReceived.ToString())
         Dim total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
-        Dim percentage As Double = (received / total) * 100
+        Dim percentage As Double = If(total > 0, (received / total) * 100, 0)
 
         LabelSize.Text = "Downloaded: " & Math.Round(received / 1024 / 1000, 2).ToString & " MB out of " & Math.Round(total / 1024 / 1000, 2).ToString & " MB"
         ProgressBarSystem.Value = Integer.Parse(Math.Truncate(percentage).ToString())

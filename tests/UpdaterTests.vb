@@ -36,9 +36,12 @@ Public Class UpdaterTests
         Assert.False(Directory.Exists(Path.Combine(Work, "C:")))
     End Sub
 
-    <Fact>
-    Public Sub UpdateReplacesTheInstallFolderAndStartsTheMainProgram()
-        Start(Serve(Zip(Path.Combine(Root, "stubs", "bin", "Debug", "net48", "Global Access.exe"))), Install)
+    ' With the archive's Content-Length, and with none (its size is then unknown).
+    <Theory>
+    <InlineData(-1)>
+    <InlineData(0)>
+    Public Sub UpdateReplacesTheInstallFolderAndStartsTheMainProgram(length As Integer)
+        Start(Serve(Zip(Path.Combine(Root, "stubs", "bin", "Debug", "net48", "Global Access.exe")), length), Install)
         Dim output = Updater.StandardOutput.ReadToEndAsync()
         Assert.True(Updater.WaitForExit(30000) AndAlso output.Wait(30000))
         Assert.Contains("Main program started", output.Result)
@@ -91,7 +94,7 @@ Public Class UpdaterTests
     End Function
 
     ' Answers one request on 127.0.0.1 with body (404 when it is Nothing); given a Content-Length,
-    ' it sends that instead of the body's and holds the connection open until the test ends.
+    ' it sends that instead of the body's and holds the connection open until the test ends; given 0, it sends none.
     Private Function Serve(body As Byte(), Optional length As Integer = -1) As String
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
@@ -99,10 +102,10 @@ Public Class UpdaterTests
                      Using client = listener.AcceptTcpClient(), stream = client.GetStream(), reader As New StreamReader(stream)
                          Do While reader.ReadLine() <> "" : Loop
                          Dim head = If(body Is Nothing, "404 Not Found" & vbCrLf & "Content-Length: 0",
-                                       "200 OK" & vbCrLf & "Content-Length: " & If(length < 0, body.Length, length))
+                                       "200 OK" & If(length = 0, "", vbCrLf & "Content-Length: " & If(length < 0, body.Length, length)))
                          stream.Write(Encoding.ASCII.GetBytes("HTTP/1.0 " & head & vbCrLf & vbCrLf))
                          If body IsNot Nothing Then stream.Write(body)
-                         If length >= 0 Then Hold.WaitOne()
+                         If length > 0 Then Hold.WaitOne()
                      End Using
                      listener.Stop()
                  End Sub)
