@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.Net
 Public Class Updater
 
-    Private ReadToClose As Boolean = False
+    Private ReadyToClose As Boolean = False
     Private link As String = If(Environment.GetEnvironmentVariable("UPDATE_LINK"), "https://updates.example/Global-Access/LastedVersionFiles.zip")
     Private speedtimer As New Stopwatch
     Private InstallPath As String
@@ -16,7 +16,7 @@ Public Class Updater
             InstallPath = Replace(arg, """", "")
         Else
             MsgBox("Please insert a valid argument!", MsgBoxStyle.Critical)
-            ReadToClose = True
+            ReadyToClose = True
             End
         End If
 
@@ -25,7 +25,7 @@ Public Class Updater
     End Sub
 
     Private Sub Updater_Closing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        If Not ReadToClose Then
+        If Not ReadyToClose Then
             If MsgBox("Do you want to cancel the update(s)?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Global Access") = MsgBoxResult.Yes Then
                 Try
                     My.Computer.FileSystem.DeleteDirectory("C:\GA_temp", FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -58,7 +58,7 @@ Public Class Updater
             client.DownloadFileAsync(New Uri(link), "C:\GA_temp\files.tmp")
         Catch ex As Exception
             MsgBox("Could not download the update(s)!", MsgBoxStyle.Critical, "Global Access")
-            ReadToClose = True
+            ReadyToClose = True
             End
         End Try
 
@@ -87,7 +87,7 @@ Public Class Updater
 
             End Try
             MsgBox("Could not download the update(s)!", MsgBoxStyle.Critical, "Global Access")
-            ReadToClose = True
+            ReadyToClose = True
             End
         End If
 
@@ -108,7 +108,7 @@ Public Class Updater
             ZipFile.ExtractToDirectory("C:\GA_temp\files.tmp", InstallPath)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical)
-            ReadToClose = True
+            ReadyToClose = True
             End
         End Try
     End Sub
@@ -118,11 +118,11 @@ Public Class Updater
 
         Try
             Process.Start(InstallPath & "\Global Access.exe")
-            ReadToClose = True
+            ReadyToClose = True
             End
         Catch ex As Exception
             MsgBox("Could not start Global Access!", MsgBoxStyle.Critical, "Global Access")
-            ReadToClose = True
+            ReadyToClose = True
             End
         End Try
 
