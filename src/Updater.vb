@@ -66,13 +66,13 @@ Public Class Updater
 
     Private Sub client_ProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
         If InvokeRequired Then Invoke(New DownloadProgressChangedEventHandler(AddressOf client_ProgressChanged), sender, e) : Exit Sub
-        Dim received As Double = Double.Parse(e.BytesReceived.ToString())
-        Dim total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim received As Double = e.BytesReceived
+        Dim total As Double = e.TotalBytesToReceive
         Dim percentage As Double = If(total > 0, (received / total) * 100, 0)
 
         LabelSize.Text = "Downloaded: " & Math.Round(received / 1024 / 1000, 2).ToString & " MB out of " & Math.Round(total / 1024 / 1000, 2).ToString & " MB"
-        ProgressBarSystem.Value = Integer.Parse(Math.Truncate(percentage).ToString())
-        LabelPourcentage.Text = Integer.Parse(Math.Truncate(percentage).ToString()) & "%"
+        ProgressBarSystem.Value = CInt(Math.Truncate(percentage))
+        LabelPourcentage.Text = CInt(Math.Truncate(percentage)) & "%"
         LabelSpeed.Text = "Speed: " & Math.Round(received / 1024 / 1000 / speedtimer.Elapsed.TotalSeconds, 2).ToString & " MB/s"
     End Sub
 
